@@ -453,7 +453,7 @@ Public Class WDFileSystem
         ret.Add(0)
         While number > 0
             ret.Add(CType(number Mod 256, Byte))
-            number = CLng(Int(number / 256))
+            number \= 256
         End While
         ret(0) = CByte(ret.Count - 1)
         Return ret.ToArray()
