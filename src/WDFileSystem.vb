@@ -129,8 +129,9 @@ Public Class WDFileSystem
     ''' <param name="itempath"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function getFileSize(itempath As String) As Object
+    Public Function getFileSize(itempath As String, Optional depth As Integer = 0) As Object
         Dim ii_tmp As ItemInfo = ReadItemInfoFromMemory(itempath)
+        If ii_tmp Is Nothing OrElse depth > _item_list.Count Then Return -1
         Select Case ii_tmp.type
             Case ItemType.File
                 Return ii_tmp.size
@@ -138,7 +139,7 @@ Public Class WDFileSystem
                 If ii_tmp.size >= 0 Then
                     Return ii_tmp.size
                 Else
-                    Return getFileSize(ii_tmp.point_to)
+                    Return getFileSize(ii_tmp.point_to, depth + 1)
                 End If
             Case Else
                 Return -1
@@ -206,7 +207,7 @@ Public Class WDFileSystem
     ''' <param name="count">尝试读小于等于这么多</param>
     ''' <returns>读到的数量</returns>
     ''' <remarks></remarks>
-    Public Function Read(itempath As String, buff() As Byte, srcoffset As Long, buffoffset As Long, count As Long) As Long
+    Public Function Read(itempath As String, buff() As Byte, srcoffset As Long, buffoffset As Long, count As Long, Optional depth As Integer = 0) As Long
         Dim addr As Long = FindItem(itempath)
         If addr < 0 Then
             Throw New IO.FileNotFoundException()
@@ -215,7 +216,8 @@ Public Class WDFileSystem
         Dim ii As ItemInfo = ReadItemInfoFromMemory(addr)
         '链接，释放
         If ii.type = ItemType.Link Then
-            Return Read(ii.point_to, buff, srcoffset, buffoffset, count)
+            If depth > _item_list.Count Then Throw New FileNotFoundException()
+            Return Read(ii.point_to, buff, srcoffset, buffoffset, count, depth + 1)
         End If
         _file_stream.Seek(addr, SeekOrigin.Begin)
         '文件，开始读
@@ -231,7 +233,7 @@ Public Class WDFileSystem
 
         _file_stream.Seek(srcoffset, SeekOrigin.Current)
 
-        If addr + srcoffset + count > addr + ii.size Then count = addr + ii.size - (addr + srcoffset)
+        If addr + srcoffset + count > addr + ii.size Then count = Math.Max(addr + ii.size - (addr + srcoffset), 0)
 
         Return _file_stream.Read(buff, CType(buffoffset, Integer), CType(count, Integer))
     End Function
@@ -241,7 +243,7 @@ Public Class WDFileSystem
     ''' <param name="itempath"></param>
     ''' <param name="filename"></param>
     ''' <remarks></remarks>
-    Public Sub SaveFile(itempath As String, filename As String)
+    Public Sub SaveFile(itempath As String, filename As String, Optional depth As Integer = 0)
         Dim itemaddr As Long = FindItem(itempath)
         If itemaddr < 0 Then
             Throw New FileNotFoundException()
@@ -279,7 +281,8 @@ Public Class WDFileSystem
                 finfo.LastWriteTime = New DateTime(modifytime)
                 finfo.LastAccessTime = finfo.LastWriteTime
             Case ItemType.Link
-                SaveFile(ReadString(), filename)
+                If depth > _item_list.Count Then Throw New FileNotFoundException()
+                SaveFile(ReadString(), filename, depth + 1)
             Case Else
                 Throw New FileNotFoundException
         End Select
@@ -499,7 +502,7 @@ Public Class WDFileSystem
                 Try
                     _file_stream.Close()
                 Catch ex As Exception
-
+                    Throw
                 End Try
                 _file_stream.Dispose()
             End If

@@ -93,6 +93,23 @@ Public Class WDFileSystemTests
     End Sub
 
     <Fact>
+    Public Sub OpensImageWithDanglingAndCyclicLinks()
+        Dim image As String = Path.Combine(dir, "links.wdfs")
+        Using fs As New WDFileSystem(image, FileMode.Create, FileAccess.ReadWrite)
+            fs.WriteStartFlag("disk")
+            fs.AddItem("/x", ItemType.Link, 0, 0, "/missing")
+            fs.AddItem("/p", ItemType.Link, 0, 0, "/q")
+            fs.AddItem("/q", ItemType.Link, 0, 0, "/p")
+            fs.WriteEndFlag()
+        End Using
+        Using fs As New WDFileSystem(image)
+            Assert.Equal({-1L, -1L, -1L}, fs.ItemList.Select(Function(ii) ii.size))
+            Assert.Throws(Of FileNotFoundException)(Sub() fs.Read("/p", New Byte(0) {}, 0, 0, 1))
+            Assert.Throws(Of FileNotFoundException)(Sub() fs.SaveFile("/p", Path.Combine(dir, "p")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReadsAtOffsetThroughLinkAndCutsAtEnd()
         Using fs As New WDFileSystem(WriteImage())
             Dim buff(9) As Byte
