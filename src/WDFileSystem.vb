@@ -167,10 +167,9 @@ Public Class WDFileSystem
         If addr < 0 Then Throw New FileNotFoundException()
 
         _file_stream.Seek(addr, SeekOrigin.Begin)
-        Dim v_itempath As String = ReadString()
         Dim ret As New ItemInfo()
         ret.addr = addr
-        ret.path = v_itempath
+        ret.path = ReadString()
         ret.type = CType(_file_stream.ReadByte(), ItemType)
         ret.createtime = ReadNumber()
         ret.modifytime = ReadNumber()
@@ -424,7 +423,7 @@ Public Class WDFileSystem
 
     Public Shared Sub StreamCpy(src As Stream, des As Stream)
         While src.Position < src.Length
-            Dim buff(CType(buffsize - 1, Integer)) As Byte
+            Dim buff(buffsize - 1) As Byte
             Dim c As Integer = src.Read(buff, 0, buffsize)
             des.Write(buff, 0, c)
             ChangeRate(CInt(src.Position / src.Length * 100))
