@@ -498,11 +498,7 @@ Public Class WDFileSystem
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                Try
-                    _file_stream.Close()
-                Catch ex As Exception
-                    Throw
-                End Try
+                _file_stream.Close()
                 _file_stream.Dispose()
             End If
         End If
